@@ -40,7 +40,7 @@ Public Class KeyCode
                 kName = kNamev
             Case "TextBox"
                 kName = kNamev.Text
-            Case "Object"
+            Case "Object", "Control()"
                 For Each I In kNamev
                     If I.Text <> "" Then
                         kName = kName & I.Text & "|"

@@ -28,6 +28,15 @@ Public Class KeyCodeTests
     End Sub
 
     <Fact>
+    Public Sub J6_KeyFromGroupOfControlsSkipsBlanks()
+        Dim group As Control() = {New TextBox(), New TextBox(), New TextBox(), New TextBox()}
+        group(0).Text = "Alice"
+        group(2).Text = "Smith"
+        group(3).Text = "ACME"
+        Assert.Equal("0WII66XE3FZ29V5B", keys.KeyGen(group, "secret", 2))
+    End Sub
+
+    <Fact>
     Public Sub J5_KeyFromFieldsSkipsBlanks()
         Dim fields As String() = {"Alice", "", "Smith", "ACME"}
         Assert.Equal("0WII66XE3FZ29V5B", keys.KeyGen(fields, "secret", 2))
