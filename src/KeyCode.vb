@@ -85,7 +85,7 @@ Public Class KeyCode
         Next
 
         For counter = 0 To 512
-            sTemp = (0 + sTemp + counter) Mod 256
+            sTemp = (sTemp + counter) Mod 256
             hold2 = keyMat(counter)
             keyMat(counter) = keyMat(sTemp)
             keyMat(sTemp) = hold2
@@ -111,7 +111,7 @@ Public Class KeyCode
             bTemp = False
             ' This now alternates them
             For counter = 0 To 512
-                If bTemp = True Then
+                If bTemp Then
                     kMat(keyMat(counter)) = 48 + rTemp
                     rTemp = rTemp + 1
                     If rTemp = 10 Then
@@ -182,8 +182,6 @@ Public Class KeyCode
         Next
 
         KeyGen = cRet
-
-        Exit Function
 
     End Function
 
