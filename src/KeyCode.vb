@@ -9,41 +9,41 @@ Public Class KeyCode
         '---------------------------------------------------------------------------------------
 
         Dim kName As String
-        Dim sTemp, kMat(512), kNameLen As Integer
-        Dim I As Control
+        Dim swapIdx, charMap(512), kNameLen As Integer
+        Dim ctl As Control
         Dim idx As Integer
         Dim cRet As String
         Dim counter As Integer
-        Dim bTemp As Boolean
-        Dim rTemp As Integer
-        Dim rtHold As Integer
+        Dim digitNext As Boolean
+        Dim digit As Integer
+        Dim letter As Integer
 
-        Dim h As Integer
+        Dim keyLen As Integer
         Dim z As Integer
         Dim pairPos As Integer
-        Dim ntemp As Integer
+        Dim keyValue As Integer
 
         Dim kSlot(16) As Integer
-        Dim kName1(16) As Integer
+        Dim nameHash(16) As Integer
         Dim passLen As Integer
-        Dim kPass1(16) As Integer
+        Dim passHash(16) As Integer
 
-        Dim code As String
-        Dim hold2 As Integer
-        Dim sum1, sum2, sum As Integer
+        Dim nameType As String
+        Dim hold As Integer
+        Dim nameSum, passSum, sum As Integer
         Dim keyMat(512) As Integer
 
-        code = TypeName(kNamev)
+        nameType = TypeName(kNamev)
 
-        Select Case code
+        Select Case nameType
             Case "String"
                 kName = kNamev
             Case "TextBox"
                 kName = kNamev.Text
             Case "Object", "Control()"
-                For Each I In kNamev
-                    If I.Text <> "" Then
-                        kName = kName & I.Text & "|"
+                For Each ctl In kNamev
+                    If ctl.Text <> "" Then
+                        kName = kName & ctl.Text & "|"
                     End If
                 Next
                 kName = Left(kName, Len(kName) - 1)
@@ -55,7 +55,7 @@ Public Class KeyCode
                 Next
                 kName = Left(kName, Len(kName) - 1)
             Case Else
-                MsgBox(code & " is an unsupported type to be passed to KeyGen")
+                MsgBox(nameType & " is an unsupported type to be passed to KeyGen")
         End Select
 
         kNameLen = Len(kName)
@@ -78,64 +78,64 @@ Public Class KeyCode
         kSlot(15) = 78
         kSlot(16) = 164
 
-        sTemp = 0
+        swapIdx = 0
 
         For counter = 0 To 512
             keyMat(counter) = counter
         Next
 
         For counter = 0 To 512
-            sTemp = (sTemp + counter) Mod 256
-            hold2 = keyMat(counter)
-            keyMat(counter) = keyMat(sTemp)
-            keyMat(sTemp) = hold2
+            swapIdx = (swapIdx + counter) Mod 256
+            hold = keyMat(counter)
+            keyMat(counter) = keyMat(swapIdx)
+            keyMat(swapIdx) = hold
         Next
 
         If kType = 1 Then
-            rTemp = 0
-            h = 16
+            digit = 0
+            keyLen = 16
             cRet = Space(16)
             'this is the types number are the only ones chosen from the array..
             For counter = 0 To 512
-                kMat(keyMat(counter)) = 48 + rTemp
-                rTemp = rTemp + 1
-                If rTemp = 10 Then
-                    rTemp = 0
+                charMap(keyMat(counter)) = 48 + digit
+                digit = digit + 1
+                If digit = 10 Then
+                    digit = 0
                 End If
             Next
         ElseIf kType = 2 Then
-            rTemp = 0
-            rtHold = 0
-            h = 16
+            digit = 0
+            letter = 0
+            keyLen = 16
             cRet = Space(16)
-            bTemp = False
+            digitNext = False
             ' This now alternates them
             For counter = 0 To 512
-                If bTemp Then
-                    kMat(keyMat(counter)) = 48 + rTemp
-                    rTemp = rTemp + 1
-                    If rTemp = 10 Then
-                        rTemp = 0
+                If digitNext Then
+                    charMap(keyMat(counter)) = 48 + digit
+                    digit = digit + 1
+                    If digit = 10 Then
+                        digit = 0
                     End If
-                    bTemp = False
+                    digitNext = False
                 Else
-                    kMat(keyMat(counter)) = 65 + rtHold
-                    rtHold = rtHold + 1
-                    If rtHold = 26 Then
-                        rtHold = 0
+                    charMap(keyMat(counter)) = 65 + letter
+                    letter = letter + 1
+                    If letter = 26 Then
+                        letter = 0
                     End If
-                    bTemp = True
+                    digitNext = True
                 End If
             Next
         Else
-            h = 8
+            keyLen = 8
             cRet = Space(19)
         End If
         z = 1
 
         For counter = 1 To kNameLen
-            kName1(z) = (kName1(z) + Asc(Mid(kName, counter, 1))) Xor 18
-            sum1 = sum1 + kName1(z)
+            nameHash(z) = (nameHash(z) + Asc(Mid(kName, counter, 1))) Xor 18
+            nameSum = nameSum + nameHash(z)
             z = z + 1
             If z = 9 Then
                 z = 1
@@ -143,29 +143,29 @@ Public Class KeyCode
         Next
 
         For counter = 1 To passLen
-            kPass1(z) = (kPass1(z) + Asc(Mid(kPass, counter, 1))) Xor 25
-            sum2 = sum2 + kPass1(z)
+            passHash(z) = (passHash(z) + Asc(Mid(kPass, counter, 1))) Xor 25
+            passSum = passSum + passHash(z)
             z = z + 1
             If z = 9 Then
                 z = 1
             End If
         Next
 
-        sum = (sum1 + sum2) Mod 512
+        sum = (nameSum + passSum) Mod 512
 
         z = 1
         pairPos = 1
 
-        For counter = 1 To h
+        For counter = 1 To keyLen
 
-            kPass1(counter) = kPass1(counter) Xor kSlot(counter)
-            ntemp = Math.Abs(((kName1(counter) Xor kPass1(counter)) Mod 512) - sum)
+            passHash(counter) = passHash(counter) Xor kSlot(counter)
+            keyValue = Math.Abs(((nameHash(counter) Xor passHash(counter)) Mod 512) - sum)
 
             If kType = 3 Then
-                If ntemp < 16 Then
-                    Mid(cRet, z, 2) = "0" & Hex(ntemp)
+                If keyValue < 16 Then
+                    Mid(cRet, z, 2) = "0" & Hex(keyValue)
                 Else
-                    Mid(cRet, z, 2) = Hex(ntemp)
+                    Mid(cRet, z, 2) = Hex(keyValue)
                 End If
                 If pairPos = 2 And z < 18 Then
                     z = z + 1
@@ -177,7 +177,7 @@ Public Class KeyCode
                     pairPos = 1
                 End If
             Else
-                Mid(cRet, counter, 1) = Chr(kMat(ntemp))
+                Mid(cRet, counter, 1) = Chr(charMap(keyValue))
             End If
         Next
 
