@@ -3,9 +3,9 @@ Public Class KeyCode
     Function KeyGen(ByVal kNamev As Object, ByVal kPass As String, ByVal kType As Integer) As String
         On Error Resume Next
 
-        'kName -> String to Encrypt
-        'kPass -> Password Embeded
-        'kType -> Type Of Cdkey Generated (1 - numerical ,2 - alfanumerical,3 - hexadecimal)
+        'kNamev -> String to Encrypt
+        'kPass -> Password Embedded
+        'kType -> Type Of Cdkey Generated (1 - numerical ,2 - alphanumerical,3 - hexadecimal)
         '---------------------------------------------------------------------------------------
 
         Dim kName As String
@@ -95,7 +95,7 @@ Public Class KeyCode
             digit = 0
             keyLen = 16
             cRet = Space(16)
-            'this is the types number are the only ones chosen from the array..
+            ' Only digits are put in the map
             For counter = 0 To 512
                 charMap(keyMat(counter)) = 48 + digit
                 digit = digit + 1
@@ -109,7 +109,7 @@ Public Class KeyCode
             keyLen = 16
             cRet = Space(16)
             digitNext = False
-            ' This now alternates them
+            ' Letters and digits alternate, a letter first
             For counter = 0 To 512
                 If digitNext Then
                     charMap(keyMat(counter)) = 48 + digit
